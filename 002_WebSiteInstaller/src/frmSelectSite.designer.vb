@@ -1,4 +1,5 @@
 Option Explicit On
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmSelectSite
     Inherits System.Windows.Forms.Form
 

@@ -10,7 +10,7 @@ using Lucene.Net.Analysis.Standard;
 using Lucene.Net.Documents;
 using Lucene.Net.Index;
 using Lucene.Net.Search;
-using Lucene.Net.QueryParsers;
+using Lucene.Net.QueryParsers.Classic;
 using Lucene.Net.Analysis;
 using System.IO;
 using Lucene.Net.Search.Highlight;
@@ -23,15 +23,8 @@ using PELVIFEN.Utils.Text;
 
 namespace PELVIFEN.Web
 {
-    public class WebForm1 : System.Web.UI.Page
+    public partial class WebForm1 : System.Web.UI.Page
     {
-        protected HtmlInputHidden advSearchVis;
-        protected HtmlInputHidden advSearchFormat;
-        protected TextBox TextBoxQuery;
-        protected Button ButtonSearch;
-        protected Repeater Repeater1;
-        protected HtmlForm Form1;
-
         protected void Page_Load(object sender, System.EventArgs e)
         {
             if (Page.IsPostBack)
@@ -54,7 +47,7 @@ namespace PELVIFEN.Web
                     try
                     {
                         //this only checks if the index has been built - doesnt actually return of a valid index reader
-                        if (IndexReader.IndexExists(ConfigurationSettings.AppSettings["indexPath"]))
+                        if (DirectoryReader.IndexExists(Lucene.Net.Store.FSDirectory.Open(ConfigurationSettings.AppSettings["indexPath"])))
                         {
                             search();
                         }
@@ -108,9 +101,9 @@ namespace PELVIFEN.Web
             else
                 try
                 {
-                    IndexReader indexReader = IndexReader.Open(ConfigurationSettings.AppSettings["indexPath"]);
-                    int noDocs = indexReader.NumDocs();
-                    indexReader.Close();
+                    IndexReader indexReader = DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(ConfigurationSettings.AppSettings["indexPath"]));
+                    int noDocs = indexReader.NumDocs;
+                    indexReader.Dispose();
                     return "Searching " + noDocs.ToString() + " documents.";
                 }
                 catch (Exception)
@@ -131,15 +124,15 @@ namespace PELVIFEN.Web
 
             //create a new search object
             BooleanQuery andQuery = new BooleanQuery();
-            Lucene.Net.Search.IndexSearcher searcher = new IndexSearcher(indexPath);
+            Lucene.Net.Search.IndexSearcher searcher = new IndexSearcher(DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(indexPath)));
 
             string qString = "(" + SearchQuery + ")";
             if (Request.QueryString["FormatFilter"] != null && !Request.QueryString["FormatFilter"].Equals("none"))
             {
                 if (!qString.ToLower().Equals("(all)"))
                 {
-                    Query must = QueryParser.Parse(qString, "fts", analyzer);
-                    andQuery.Add(must, true, false);
+                    Query must = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                    andQuery.Add(must, Occur.MUST);
                 }
                 qString = "";
                 if (Request.QueryString["FormatFilter"].Equals("img"))
@@ -152,42 +145,42 @@ namespace PELVIFEN.Web
                 }
 
             
-                Query must2 = QueryParser.Parse(qString, "fts", analyzer);
-                andQuery.Add(must2, true, false);
+                Query must2 = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                andQuery.Add(must2, Occur.MUST);
             }
             else
             {
-                Query must = QueryParser.Parse(qString, "fts", analyzer);
-                andQuery.Add(must, true, false);
+                Query must = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                andQuery.Add(must, Occur.MUST);
             }
 
             foreach (String mn in currentGroups)
             {
-                andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + mn)), false, true);
+                andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + mn)), Occur.MUST_NOT);
             }
 
 
-            andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + Request.ServerVariables["AUTH_USER"])), false, true);
+            andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + Request.ServerVariables["AUTH_USER"])), Occur.MUST_NOT);
 
 
             BooleanQuery perQ = new BooleanQuery();
             foreach (String mn in currentGroups)
             {
-                perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + mn)), false, false);
+                perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + mn)), Occur.SHOULD);
             }
-            perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + Request.ServerVariables["AUTH_USER"])), false, false);
-            andQuery.Add(perQ, false, false);
+            perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + Request.ServerVariables["AUTH_USER"])), Occur.SHOULD);
+            andQuery.Add(perQ, Occur.SHOULD);
 
             Results.Columns.Add("title", typeof(string));
             Results.Columns.Add("sample", typeof(string));
             Results.Columns.Add("path", typeof(string));
 
-            Hits hits = searcher.Search(andQuery);
-            total = hits.Length();
+            TopDocs hits = searcher.Search(andQuery, int.MaxValue);
+            total = hits.TotalHits;
 
             //generate hit highlights
             Highlighter highlighter = new Highlighter(new QueryScorer(andQuery));
-            highlighter.SetTextFragmenter(new SimpleFragmenter(200));
+            highlighter.TextFragmenter = new SimpleFragmenter(200);
 
             startAt = initStartAt();
             int maxHits = smallerOf(total, maxResults + startAt);
@@ -196,13 +189,13 @@ namespace PELVIFEN.Web
 
             for (int i = startAt; i < maxHits; i++)
             {
-                Document doc = hits.Doc(i);
+                Document doc = searcher.Doc(hits.ScoreDocs[i].Doc);
                 string path = doc.Get("fullname");
                 string body = doc.Get("body");
 
                 DataRow row = Results.NewRow();
 
-                TokenStream tokenStream = analyzer.TokenStream("name", new StringReader(doc.Get("name")));
+                TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(doc.Get("name")));
                 row["title"] = highlighter.GetBestFragments(tokenStream, Server.HtmlEncode(doc.Get("name")), 8, "...");
 
                 if (row["title"].ToString() == "")
@@ -210,7 +203,7 @@ namespace PELVIFEN.Web
                 row["title"] = row["title"] + "." + doc.Get("extension");
                 row["path"] = Server.HtmlEncode(path);
 
-                TokenStream tokenStream2 = analyzer.TokenStream("body", new StringReader(Server.HtmlEncode(body)));
+                TokenStream tokenStream2 = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
 
                 string extension = doc.Get("extension").ToString();
                 if (extension.ToLower() == "bmp" 
@@ -252,7 +245,7 @@ namespace PELVIFEN.Web
                 Results.Rows.Add(row);
             }
 
-            searcher.Close();
+            searcher.IndexReader.Dispose();
             duration = DateTime.Now - startTime;
             fromItem = startAt + 1;
             total = total - docCount;
@@ -265,7 +258,7 @@ namespace PELVIFEN.Web
             bool deny = false;
             foreach (Lucene.Net.Documents.Field field in doc.GetFields("ACCESSRULE"))
             {
-                string value = field.StringValue();
+                string value = field.GetStringValue();
                 if (value.Split("{".ToCharArray())[0] == "ALLOW")
                 {
                     foreach (String currentGroup in currentGroups)
@@ -553,7 +546,7 @@ namespace PELVIFEN.Web
         private TimeSpan duration;
         private bool searchException = false;
         private readonly int maxResults = 10;
-        internal Lucene.Net.Analysis.Analyzer analyzer = new StandardAnalyzer();
+        internal Lucene.Net.Analysis.Analyzer analyzer = new StandardAnalyzer(Lucene.Net.Util.LuceneVersion.LUCENE_48);
         private List<string> currentGroups = new List<string>();
 
         protected void ButtonSearch_Click(object sender, EventArgs e)
@@ -589,7 +582,9 @@ namespace PELVIFEN.Web
             if (currentUser == null) return null;
 
             List<string> groupNames = new List<string>();
-            IdentityReferenceCollection refCollection = currentUser.Groups;
+            IdentityReferenceCollection refCollection;
+            // Mono's WindowsIdentity has no Groups (NotImplementedException): search on with none.
+            try { refCollection = currentUser.Groups; } catch (NotImplementedException) { return groupNames; }
             foreach (IdentityReference reference in refCollection)
             {
                 NTAccount acct = (NTAccount)reference.Translate(typeof(NTAccount));
@@ -601,8 +596,6 @@ namespace PELVIFEN.Web
 
         #region License Code
 
-        protected Panel pnlEvalEXP;
-        protected Panel pnlLicenseException;
         private bool licenseOK()
         {
             try
@@ -617,9 +610,9 @@ namespace PELVIFEN.Web
                     }
                     try
                     {
-                        IndexReader indexReader = IndexReader.Open(ConfigurationSettings.AppSettings["indexPath"]);
-                        int noDocs = indexReader.NumDocs();
-                        indexReader.Close();
+                        IndexReader indexReader = DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(ConfigurationSettings.AppSettings["indexPath"]));
+                        int noDocs = indexReader.NumDocs;
+                        indexReader.Dispose();
                         if (noDocs > (int.Parse(Session["LICENSEDOCS"].ToString())))
                         {
                             pnlLicenseException.Visible = true;
@@ -635,9 +628,9 @@ namespace PELVIFEN.Web
                 {
                     try
                     {
-                        IndexReader indexReader = IndexReader.Open(ConfigurationSettings.AppSettings["indexPath"]);
-                        int noDocs = indexReader.NumDocs();
-                        indexReader.Close();
+                        IndexReader indexReader = DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(ConfigurationSettings.AppSettings["indexPath"]));
+                        int noDocs = indexReader.NumDocs;
+                        indexReader.Dispose();
                         if (noDocs > (int.Parse(Session["LICENSEDOCS"].ToString())))
                         {
                             pnlLicenseException.Visible = true;

@@ -27,6 +27,16 @@ namespace PELVIFEN.Web
         private static readonly string[] AdvancedSearchFormats = { "Any", "doc", "xls", "rtf", "txt", "img", "pdf" };
 
         /// <summary>
+        /// Static markup of the document's start: doctype, head with the page's script, body.
+        /// </summary>
+        private const string DocumentStartMarkup =
+            "<!DOCTYPE html PUBLIC \"-//W3C//DTD XHTML 1.0 Transitional//EN\" \"http://www.w3.org/TR/xhtml1/DTD/xhtml1-transitional.dtd\">\r\n<html xmlns=\"http://www.w3.org/1999/xhtml\">\r\n<head>\r\n    <title>Scout :: Search</title>\r\n    <link type=\"text/css\" rel=\"stylesheet\" href=\"main.css\" />\r\n    <script type=\"text/javascript\">\r\n" +
+            "        function showAdvSearch() {\r\n            var table = document.getElementById('tblADV');\r\n            var visible = table.style.display == 'none';\r\n            table.style.display = visible ? 'block' : 'none';\r\n            document.getElementById('advSearchVis').value = visible ? 'true' : 'false';\r\n            document.getElementById('lnkAdv').innerHTML = visible ? 'Less Seach Options' : 'More Seach Options';\r\n        }\r\n" +
+            "        function selectFormat() {\r\n            document.getElementById('advSearchFormat').value = document.getElementById('ddlFormat').value;\r\n        }\r\n" +
+            "        function showIndexDetails() {\r\n            document.getElementById('indexStatus').className = '';\r\n            document.getElementById('frmStatus').src = 'indexStatus.aspx';\r\n        }\r\n" +
+            "    </script>\r\n</head>\r\n<body>\r\n";
+
+        /// <summary>
         /// Static markup around the advanced search bindings.
         /// </summary>
         private static readonly string[] AdvancedSearchMarkup =
@@ -67,6 +77,7 @@ namespace PELVIFEN.Web
             EnableViewState = false;
             InitializeCulture();
 
+            Controls.Add(new LiteralControl(DocumentStartMarkup));
             Controls.Add(BuildForm());
             Controls.Add(new LiteralControl("\r\n</body>\r\n</html>\r\n"));
 
@@ -104,7 +115,7 @@ namespace PELVIFEN.Web
             TextBoxQuery.ApplyStyleSheetSkin(this);
             TextBoxQuery.Width = Unit.Pixel(250);
             TextBoxQuery.ID = "TextBoxQuery";
-            TextBoxQuery.DataBinding += (s, args) => TextBoxQuery.Text = ToText(Q);
+            TextBoxQuery.DataBinding += (s, args) => TextBoxQuery.Text = ToText(SearchQuery);
 
             ButtonSearch = new Button();
             ButtonSearch.ApplyStyleSheetSkin(this);
@@ -128,6 +139,7 @@ namespace PELVIFEN.Web
             Form1.Controls.Add(advSearchVis);
             Form1.Controls.Add(new LiteralControl("\r\n    "));
             Form1.Controls.Add(advSearchFormat);
+            Form1.Controls.Add(new LiteralControl("\r\n        <table align=\"center\">\r\n            <tr>\r\n                <td>\r\n                                "));
             Form1.Controls.Add(TextBoxQuery);
             Form1.Controls.Add(new LiteralControl("\r\n                </td>\r\n                <td>\r\n                                "));
             Form1.Controls.Add(ButtonSearch);

@@ -18,9 +18,9 @@ public class indexStatus : System.Web.UI.Page, System.Web.SessionState.IRequires
         {
             // Opens the index at the path in the indexPath app setting on every call; a missing
             // setting or unreadable index lands in the catch below.
-            Lucene.Net.Index.IndexReader reader = Lucene.Net.Index.IndexReader.Open(ConfigurationSettings.AppSettings["indexPath"]);
-            int count = reader.NumDocs();
-            reader.Close();
+            Lucene.Net.Index.IndexReader reader = Lucene.Net.Index.DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(ConfigurationSettings.AppSettings["indexPath"]));
+            int count = reader.NumDocs;
+            reader.Dispose();
             return count.ToString() + " documents.";
         }
         catch (Exception)
