@@ -25,6 +25,8 @@ namespace PELVIFEN.Plugin.RTF
             RichTextBox c_rtf = new RichTextBox();
             try
             {
+                // Mono's RichTextBox loads any content as RTF, where Windows' refuses what is not RTF.
+                if (!System.IO.File.ReadAllText(path).StartsWith(@"{\rtf")) return "";
                 c_rtf.LoadFile(path);
             }
             catch (Exception)
