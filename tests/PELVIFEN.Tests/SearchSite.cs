@@ -4,6 +4,7 @@ using System.IO;
 using System.Net;
 using System.Net.Http;
 using System.Net.Sockets;
+using System.Text.RegularExpressions;
 using System.Threading;
 using Lucene.Net.Analysis.Standard;
 using Lucene.Net.Documents;
@@ -32,7 +33,7 @@ namespace PELVIFEN.Tests
             TestPaths.Run("cp", "-r " + Path.Combine(TestPaths.Out, "Web") + " " + Folder);
             IndexPath = Path.Combine(Folder, "index");
             string webConfig = Path.Combine(Folder, "Web", "web.config");
-            File.WriteAllText(webConfig, File.ReadAllText(webConfig).Replace("value=\"\"", "value=\"" + IndexPath + "\""));
+            File.WriteAllText(webConfig, Regex.Replace(File.ReadAllText(webConfig), "key=\"indexPath\" value=\"[^\"]*\"", "key=\"indexPath\" value=\"" + IndexPath + "\""));
             WriteIndex();
             WriteLicense("5000", DateTime.Today.AddDays(15));
 
@@ -102,6 +103,7 @@ namespace PELVIFEN.Tests
         {
             TestPaths.Run("kill", "-TERM " + server.Id);
             server.WaitForExit();
+            System.IO.Directory.Delete(Folder, true);
         }
     }
 

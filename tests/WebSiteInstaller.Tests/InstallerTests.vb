@@ -40,6 +40,8 @@ Public Class InstallerTests
 
     Public Sub New()
         Run("cp", "-rT " & Path.Combine(Root, "out") & " " & folder)
+        ' An index left there by an earlier start would make Install ask whether to delete it.
+        If Directory.Exists(Path.Combine(folder, "index")) Then Directory.Delete(Path.Combine(folder, "index"), True)
         Run("cp", "-rT " & Path.Combine(Root, "stubs", "windir") & " " & windir)
         File.WriteAllText(Path.Combine(folder, "Web", "Default.aspx.cs"), "")
         File.WriteAllText(Path.Combine(folder, "Web", "bin", "Default.resx"), "")
@@ -47,6 +49,7 @@ Public Class InstallerTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Directory.Exists(Shortcuts) Then Directory.Delete(Shortcuts, True)
+        Directory.Delete(windir, True)
     End Sub
 
     Private Sub WriteMetabase(ByVal sites As String)
