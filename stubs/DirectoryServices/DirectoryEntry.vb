@@ -26,7 +26,7 @@ Namespace System.DirectoryServices
             Dim names() As String = path.Substring("IIS://".Length).Split("/"c)
             If Element.GetAttribute("Name") <> names(0) Then Throw New ArgumentException("No metabase entry at " & path)
             For i As Integer = 1 To names.Length - 1
-                Element = New DirectoryEntries(Me).Find(names(i), Nothing).Element
+                Element = Children.Find(names(i), Nothing).Element
             Next
         End Sub
 
