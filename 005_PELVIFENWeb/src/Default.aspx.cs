@@ -195,7 +195,7 @@ namespace PELVIFEN.Web
 
                 DataRow row = Results.NewRow();
 
-                TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(doc.Get("name")));
+                TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(Server.HtmlEncode(doc.Get("name"))));
                 row["title"] = highlighter.GetBestFragments(tokenStream, Server.HtmlEncode(doc.Get("name")), 8, "...");
 
                 if (row["title"].ToString() == "")

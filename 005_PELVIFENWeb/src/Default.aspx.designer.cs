@@ -230,11 +230,11 @@ namespace PELVIFEN.Web
                 string path = (string)DataBinder.Eval(item, "path");
 
                 result.SetDataBoundString(0, HttpUtility.HtmlEncode(ToText(getPathClass(path))));
-                result.SetDataBoundString(1, HttpUtility.HtmlEncode(ToText(path)));
-                result.SetDataBoundString(2, HttpUtility.HtmlEncode(ToText(DataBinder.Eval(item, "title"))));
+                result.SetDataBoundString(1, ToText(path));
+                result.SetDataBoundString(2, ToText(DataBinder.Eval(item, "title")));
                 result.SetDataBoundString(3, ToText(DataBinder.Eval(item, "sample")));
-                result.SetDataBoundString(4, HttpUtility.HtmlEncode(ToText(path)));
-                result.SetDataBoundString(5, HttpUtility.HtmlEncode(ToText(getFolder(path))));
+                result.SetDataBoundString(4, ToText(path));
+                result.SetDataBoundString(5, ToText(getFolder(path)));
             };
 
             container.Controls.Add(result);

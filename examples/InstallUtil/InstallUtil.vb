@@ -15,8 +15,9 @@ Module InstallUtil
             Dim runInstaller As RunInstallerAttribute = Attribute.GetCustomAttribute(installerType, GetType(RunInstallerAttribute))
             If runInstaller Is Nothing OrElse Not runInstaller.RunInstaller Then Continue For
             Dim installer As Installer = Activator.CreateInstance(installerType)
-            ' Without the leading slash, which Mono's InstallContext keeps in the parameter's name.
-            installer.Context = New InstallContext(Nothing, New String() {"assemblypath=" & assemblyPath})
+            ' Set after creating the context: Mono's InstallContext lower-cases each argument, its value included.
+            installer.Context = New InstallContext()
+            installer.Context.Parameters("assemblypath") = assemblyPath
             Dim state As New Hashtable()
             If args(0) = "/u" Then
                 installer.Uninstall(state)

@@ -29,15 +29,17 @@ namespace PELVIFEN.Tests
         [Fact]
         public void QueryListsItsHitsWithHighlightedSamplesAndSummary()
         {
-            string page = site.Get("Default.aspx?q=beta");
+            string page = site.Get("Default.aspx?q=beta+budget");
 
-            foreach (string hit in new[] { "budget.rtf", "minutes.txt", "memo.txt" })
-            {
+            foreach (string hit in new[] { "<B>budget</B>.rtf", "R&amp;D <B>budget</B>.txt", "minutes.txt", "memo.txt" })
                 Assert.Contains(">\r\n                            " + hit + "\r\n", page);
-                Assert.Contains("href='/docs/" + hit + "'", page);
+            foreach (string path in new[] { "/docs/budget.rtf", "/docs/minutes.txt", "/docs/memo.txt", "/docs/R&amp;D budget.txt" })
+            {
+                Assert.Contains("href='" + path + "'", page);
+                Assert.Contains("<span class=\"path\">\r\n                            " + path + "\r\n", page);
             }
-            Assert.Contains("<B>beta</B> budget plan", page);
-            Assert.Contains("Results 1 - 3 of 3 for beta.", Text(page));
+            Assert.Contains("<B>beta</B> <B>budget</B> plan", page);
+            Assert.Contains("Results 1 - 4 of 4 for beta budget.", Text(page));
         }
 
         [Fact]
@@ -137,7 +139,7 @@ namespace PELVIFEN.Tests
             }
             string resource = File.ReadAllText(Path.Combine(TestPaths.Root, "006_ASP", "src", "indexStatus.aspx.txt"));
 
-            Assert.Contains(resource + "17 documents.</strong>\r\n    </div>", site.Get("indexStatus.aspx"));
+            Assert.Contains(resource + "18 documents.</strong>\r\n    </div>", site.Get("indexStatus.aspx"));
         }
 
         [Fact]

@@ -57,6 +57,7 @@ namespace PELVIFEN.Tests
                 Add(writer, "budget", "rtf", "beta budget plan", null);
                 Add(writer, "minutes", "txt", "beta meeting minutes", null);
                 Add(writer, "memo", "txt", "beta memo", null);
+                Add(writer, "R&D budget", "txt", "beta research", null);
                 Add(writer, "notice", "txt", "gamma public notice", null);
                 // Denies the user who searches: anonymous here, whose AUTH_USER is empty.
                 Add(writer, "secret", "txt", "gamma private notice", "DENY");

@@ -3,8 +3,9 @@ Imports PELVIFEN.Utils.Text
 
 ''' <summary>
 ''' The installer as the InstallUtil example starts it (examples/InstallUtil), on a copy of the
-''' install folder (out/) and a metabase that the test writes under a windir of its own. The
-''' shortcuts land in /Scout (the Start-menu folder is "" under Mono), which the tests remove.
+''' install folder (out/) at a path with upper-case letters and a metabase that the test writes
+''' under a windir of its own. The shortcuts land in /Scout (the Start-menu folder is "" under
+''' Mono), which the tests remove.
 ''' </summary>
 Public Class InstallerTests
     Implements IDisposable
@@ -24,7 +25,7 @@ Public Class InstallerTests
     End Function
 
     Private Shared Function NewFolder() As String
-        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "pelvifen-" & Guid.NewGuid().ToString("N"))).FullName
+        Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "Pelvifen-" & Guid.NewGuid().ToString("N"))).FullName
     End Function
 
     Private Shared Sub Run(ByVal program As String, ByVal arguments As String, Optional ByVal windir As String = Nothing)
