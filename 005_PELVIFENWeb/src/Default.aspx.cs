@@ -54,12 +54,15 @@ namespace PELVIFEN.Web
                     }
                     catch (FileNotFoundException)
                     {
-                        //probably a lock file exception
-                        Page_Load(this, EventArgs.Empty);
+                        //probably a lock file exception: try again, a few times at most
+                        if (++lockRetries < 3)
+                            Page_Load(this, EventArgs.Empty);
+                        else
+                            searchException = true;
                     }
                     catch (ParseException)
                     {
-                        return;                       
+                        searchException = true;
                     }
                     catch (Exception ex)
                     {
@@ -126,130 +129,136 @@ namespace PELVIFEN.Web
             BooleanQuery andQuery = new BooleanQuery();
             Lucene.Net.Search.IndexSearcher searcher = new IndexSearcher(DirectoryReader.Open(Lucene.Net.Store.FSDirectory.Open(indexPath)));
 
-            string qString = "(" + SearchQuery + ")";
-            if (Request.QueryString["FormatFilter"] != null && !Request.QueryString["FormatFilter"].Equals("none"))
+            try
             {
-                if (!qString.ToLower().Equals("(all)"))
+                string qString = "(" + SearchQuery + ")";
+                if (Request.QueryString["FormatFilter"] != null && !Request.QueryString["FormatFilter"].Equals("none"))
+                {
+                    if (!qString.ToLower().Equals("(all)"))
+                    {
+                        Query must = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                        andQuery.Add(must, Occur.MUST);
+                    }
+                    qString = "";
+                    if (Request.QueryString["FormatFilter"].Equals("img"))
+                    {
+                        qString = qString + " (extension:bmp extension:jpg extension:jpeg extension:ico extension:gif extension:wmf extension:tif extension:png) ";
+                    }
+                    else
+                    {
+                        qString = qString + " extension:" + Request.QueryString["FormatFilter"];
+                    }
+
+            
+                    Query must2 = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                    andQuery.Add(must2, Occur.MUST);
+                }
+                else
                 {
                     Query must = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
                     andQuery.Add(must, Occur.MUST);
                 }
-                qString = "";
-                if (Request.QueryString["FormatFilter"].Equals("img"))
+
+                foreach (String mn in currentGroups)
                 {
-                    qString = qString + " (extension:bmp extension:jpg extension:jpeg extension:ico extension:gif extension:wmf extension:tif extension:png) ";
-                }
-                else
-                {
-                    qString = qString + " extension:" + Request.QueryString["FormatFilter"];
+                    andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + mn)), Occur.MUST_NOT);
                 }
 
-            
-                Query must2 = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
-                andQuery.Add(must2, Occur.MUST);
-            }
-            else
-            {
-                Query must = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
-                andQuery.Add(must, Occur.MUST);
-            }
 
-            foreach (String mn in currentGroups)
-            {
-                andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + mn)), Occur.MUST_NOT);
-            }
+                andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + Request.ServerVariables["AUTH_USER"])), Occur.MUST_NOT);
 
 
-            andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + Request.ServerVariables["AUTH_USER"])), Occur.MUST_NOT);
-
-
-            BooleanQuery perQ = new BooleanQuery();
-            foreach (String mn in currentGroups)
-            {
-                perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + mn)), Occur.SHOULD);
-            }
-            perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + Request.ServerVariables["AUTH_USER"])), Occur.SHOULD);
-            andQuery.Add(perQ, Occur.SHOULD);
-
-            Results.Columns.Add("title", typeof(string));
-            Results.Columns.Add("sample", typeof(string));
-            Results.Columns.Add("path", typeof(string));
-
-            TopDocs hits = searcher.Search(andQuery, int.MaxValue);
-            total = hits.TotalHits;
-
-            //generate hit highlights
-            Highlighter highlighter = new Highlighter(new QueryScorer(andQuery));
-            highlighter.TextFragmenter = new SimpleFragmenter(200);
-
-            startAt = initStartAt();
-            int maxHits = smallerOf(total, maxResults + startAt);
-
-            int docCount = 0;
-
-            for (int i = startAt; i < maxHits; i++)
-            {
-                Document doc = searcher.Doc(hits.ScoreDocs[i].Doc);
-                string path = doc.Get("fullname");
-                string body = doc.Get("body");
-
-                DataRow row = Results.NewRow();
-
-                TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(Server.HtmlEncode(doc.Get("name"))));
-                row["title"] = highlighter.GetBestFragments(tokenStream, Server.HtmlEncode(doc.Get("name")), 8, "...");
-
-                if (row["title"].ToString() == "")
-                    row["title"] = doc.Get("name");
-                row["title"] = row["title"] + "." + doc.Get("extension");
-                row["path"] = Server.HtmlEncode(path);
-
-                TokenStream tokenStream2 = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
-
-                string extension = doc.Get("extension").ToString();
-                if (extension.ToLower() == "bmp" 
-                    || extension.ToLower() == "jpg" 
-                    || extension.ToLower() == "jpeg" 
-                    || extension.ToLower() == "png" 
-                    || extension.ToLower() == "gif"
-                    || extension.ToLower() == "ico"
-                    || extension.ToLower() == "wmf"
-                    || extension.ToLower() == "tft")
+                BooleanQuery perQ = new BooleanQuery();
+                foreach (String mn in currentGroups)
                 {
-                    row["sample"] = "<img width=\"75px\" height=\"75px\" src=\"" + row["path"] + "\" /><br />";
+                    perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + mn)), Occur.SHOULD);
                 }
-                else
+                perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + Request.ServerVariables["AUTH_USER"])), Occur.SHOULD);
+                andQuery.Add(perQ, Occur.MUST);
+
+                Results.Columns.Add("title", typeof(string));
+                Results.Columns.Add("sample", typeof(string));
+                Results.Columns.Add("path", typeof(string));
+
+                TopDocs hits = searcher.Search(andQuery, int.MaxValue);
+                total = hits.TotalHits;
+
+                //generate hit highlights
+                Highlighter highlighter = new Highlighter(new QueryScorer(andQuery));
+                highlighter.TextFragmenter = new SimpleFragmenter(200);
+
+                startAt = initStartAt();
+                int maxHits = smallerOf(total, maxResults + startAt);
+
+                int docCount = 0;
+
+                for (int i = startAt; i < maxHits; i++)
                 {
-                    row["sample"] = highlighter.GetBestFragments(tokenStream2, Server.HtmlEncode(body), 8, "...");
-                    if (row["sample"].ToString() == "")
+                    Document doc = searcher.Doc(hits.ScoreDocs[i].Doc);
+                    string path = doc.Get("fullname");
+                    string body = doc.Get("body");
+
+                    DataRow row = Results.NewRow();
+
+                    TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(Server.HtmlEncode(doc.Get("name"))));
+                    row["title"] = highlighter.GetBestFragments(tokenStream, Server.HtmlEncode(doc.Get("name")), 8, "...");
+
+                    if (row["title"].ToString() == "")
+                        row["title"] = doc.Get("name");
+                    row["title"] = row["title"] + "." + doc.Get("extension");
+                    row["path"] = Server.HtmlEncode(path);
+
+                    TokenStream tokenStream2 = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
+
+                    string extension = doc.Get("extension").ToString();
+                    if (extension.ToLower() == "bmp" 
+                        || extension.ToLower() == "jpg" 
+                        || extension.ToLower() == "jpeg" 
+                        || extension.ToLower() == "png" 
+                        || extension.ToLower() == "gif"
+                        || extension.ToLower() == "ico"
+                        || extension.ToLower() == "wmf"
+                        || extension.ToLower() == "tif")
                     {
-                        if (Server.HtmlEncode(body).Split(" ".ToCharArray()).Length > 200)
-                        {
-                            string bod = "";
-                            string[] bods = Server.HtmlEncode(body).Split(" ".ToCharArray());
-                            for (int bodd = 0; bodd < 75; bodd++)
-                            {
-                                bod = bod + " " + bods[bodd].ToString();
-                            }
-                            row["sample"] = bod;
-                        }
-                        else
-                        {
-                            row["sample"] = Server.HtmlEncode(body.Trim());
-                        }
+                        row["sample"] = "<img width=\"75px\" height=\"75px\" src=\"" + row["path"] + "\" /><br />";
                     }
-                    if (row["sample"].ToString() != ""){
-                        row["sample"] = row["sample"] + "<br />";
-                    }    
+                    else
+                    {
+                        row["sample"] = highlighter.GetBestFragments(tokenStream2, Server.HtmlEncode(body), 8, "...");
+                        if (row["sample"].ToString() == "")
+                        {
+                            if (Server.HtmlEncode(body).Split(" ".ToCharArray()).Length > 200)
+                            {
+                                string bod = "";
+                                string[] bods = Server.HtmlEncode(body).Split(" ".ToCharArray());
+                                for (int bodd = 0; bodd < 75; bodd++)
+                                {
+                                    bod = bod + " " + bods[bodd].ToString();
+                                }
+                                row["sample"] = bod;
+                            }
+                            else
+                            {
+                                row["sample"] = Server.HtmlEncode(body.Trim());
+                            }
+                        }
+                        if (row["sample"].ToString() != ""){
+                            row["sample"] = row["sample"] + "<br />";
+                        }    
+                    }
+
+                    Results.Rows.Add(row);
                 }
 
-                Results.Rows.Add(row);
+                duration = DateTime.Now - startTime;
+                fromItem = startAt + 1;
+                total = total - docCount;
+                toItem = smallerOf(startAt + maxResults, total);
             }
-
-            searcher.IndexReader.Dispose();
-            duration = DateTime.Now - startTime;
-            fromItem = startAt + 1;
-            total = total - docCount;
-            toItem = smallerOf(startAt + maxResults, total);
+            finally
+            {
+                searcher.IndexReader.Dispose();
+            }
         }
 
         private bool isAuthorized(Document doc)
@@ -340,7 +349,7 @@ namespace PELVIFEN.Web
                 case ".gif":
                 case ".ico":
                 case ".wmf":
-                case ".tft":
+                case ".tif":
                     return "pageImg";
                 case ".vb":
                 case ".htm":
@@ -545,13 +554,14 @@ namespace PELVIFEN.Web
         private int startAt, fromItem, toItem, total;
         private TimeSpan duration;
         private bool searchException = false;
+        private int lockRetries = 0;
         private readonly int maxResults = 10;
         internal Lucene.Net.Analysis.Analyzer analyzer = new StandardAnalyzer(Lucene.Net.Util.LuceneVersion.LUCENE_48);
         private List<string> currentGroups = new List<string>();
 
         protected void ButtonSearch_Click(object sender, EventArgs e)
         {
-            string st = "Default.aspx?q=" + TextBoxQuery.Text;
+            string st = "Default.aspx?q=" + HttpUtility.UrlEncode(TextBoxQuery.Text);
             if (Session["SearchADVFormat"] != null && !Session["SearchADVFormat"].Equals("none"))
             {
                 st = st + "&FormatFilter=" + Session["SearchADVFormat"];

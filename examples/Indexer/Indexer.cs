@@ -49,6 +49,9 @@ namespace PELVIFEN.Examples
                     doc.Add(new StringField("fullname", file.FullName, Field.Store.YES));
                     doc.Add(new TextField("body", body, Field.Store.YES));
                     doc.Add(new TextField("fts", name + " " + body, Field.Store.NO));
+                    // The page shows a document only to a user or group that an ALLOW rule names: this one
+                    // names the anonymous user that serve.sh serves the page to, whose AUTH_USER is empty.
+                    doc.Add(new StringField("ACCESSRULE", "ALLOW", Field.Store.YES));
                     // The plug-in's own analyzer, where it has one, else StandardAnalyzer.
                     writer.AddDocument(doc, plugin.Analyzer ?? standard);
                     Console.WriteLine("indexed " + file.FullName);

@@ -74,6 +74,7 @@ namespace PELVIFEN.Tests
                 Assert.Equal("rtf", doc.Get("extension"));
                 Assert.Equal(Path.Combine(docs, "report.rtf"), doc.Get("fullname"));
                 Assert.Equal("Quarterly bold figures", doc.Get("body").Trim());
+                Assert.Equal("ALLOW", doc.Get("ACCESSRULE"));
                 Assert.Single(searcher.Search(new TermQuery(new Term("fts", "notes")), 10).ScoreDocs);
             }
         }

@@ -67,12 +67,30 @@ namespace PELVIFEN.Tests
         }
 
         [Fact]
-        public void DocumentDeniedToTheUserIsLeftOut()
+        public void DocumentDeniedOrNotAllowedToTheUserIsLeftOut()
         {
             string page = site.Get("Default.aspx?q=gamma");
 
             Assert.Contains("notice.txt", page);
             Assert.DoesNotContain("secret.txt", page);
+            Assert.DoesNotContain("draft.txt", page);
+        }
+
+        [Fact]
+        public void SearchOverAnIndexWithAMissingFileSaysItFailed()
+        {
+            string[] files = Directory.GetFiles(site.IndexPath, "*.cfs");
+            foreach (string file in files)
+                File.Move(file, file + ".moved");
+            try
+            {
+                Assert.Contains("An Exception occured while searching", site.Get("Default.aspx?q=beta"));
+            }
+            finally
+            {
+                foreach (string file in files)
+                    File.Move(file + ".moved", file);
+            }
         }
 
         [Fact]
@@ -112,13 +130,13 @@ namespace PELVIFEN.Tests
                 Dictionary<string, string> form = new Dictionary<string, string>();
                 foreach (Match input in Regex.Matches(client.GetStringAsync(site.Url + "Default.aspx").Result, "<input [^>]*>"))
                     form[Regex.Match(input.Value, "name=\"([^\"]*)\"").Groups[1].Value] = Regex.Match(input.Value, "value=\"([^\"]*)\"").Groups[1].Value;
-                form["TextBoxQuery"] = "beta";
+                form["TextBoxQuery"] = "R&D budget";
                 form["advSearchFormat"] = "rtf";
 
                 HttpResponseMessage response = client.PostAsync(site.Url + "Default.aspx", new FormUrlEncodedContent(form)).Result;
 
                 Assert.Equal(HttpStatusCode.Found, response.StatusCode);
-                Assert.EndsWith("Default.aspx?q=beta&FormatFilter=rtf", response.Headers.Location.OriginalString);
+                Assert.EndsWith("Default.aspx?q=R%26D+budget&FormatFilter=rtf", response.Headers.Location.OriginalString);
             }
         }
 
@@ -139,7 +157,7 @@ namespace PELVIFEN.Tests
             }
             string resource = File.ReadAllText(Path.Combine(TestPaths.Root, "006_ASP", "src", "indexStatus.aspx.txt"));
 
-            Assert.Contains(resource + "18 documents.</strong>\r\n    </div>", site.Get("indexStatus.aspx"));
+            Assert.Contains(resource + "19 documents.</strong>\r\n    </div>", site.Get("indexStatus.aspx"));
         }
 
         [Fact]

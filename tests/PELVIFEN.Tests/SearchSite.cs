@@ -52,19 +52,20 @@ namespace PELVIFEN.Tests
         {
             using (IndexWriter writer = new IndexWriter(FSDirectory.Open(IndexPath), new IndexWriterConfig(LuceneVersion.LUCENE_48, new StandardAnalyzer(LuceneVersion.LUCENE_48))))
             {
+                // The rules name the user who searches: anonymous here, whose AUTH_USER is empty.
                 for (int i = 1; i <= 12; i++)
-                    Add(writer, "report" + i, "txt", "alpha quarterly figures", null);
-                Add(writer, "budget", "rtf", "beta budget plan", null);
-                Add(writer, "minutes", "txt", "beta meeting minutes", null);
-                Add(writer, "memo", "txt", "beta memo", null);
-                Add(writer, "R&D budget", "txt", "beta research", null);
-                Add(writer, "notice", "txt", "gamma public notice", null);
-                // Denies the user who searches: anonymous here, whose AUTH_USER is empty.
-                Add(writer, "secret", "txt", "gamma private notice", "DENY");
+                    Add(writer, "report" + i, "txt", "alpha quarterly figures", "ALLOW");
+                Add(writer, "budget", "rtf", "beta budget plan", "ALLOW");
+                Add(writer, "minutes", "txt", "beta meeting minutes", "ALLOW");
+                Add(writer, "memo", "txt", "beta memo", "ALLOW");
+                Add(writer, "R&D budget", "txt", "beta research", "ALLOW");
+                Add(writer, "notice", "txt", "gamma public notice", "ALLOW");
+                Add(writer, "secret", "txt", "gamma private notice", "ALLOW", "DENY");
+                Add(writer, "draft", "txt", "gamma draft notice", "ALLOWsomeone");
             }
         }
 
-        private static void Add(IndexWriter writer, string name, string extension, string body, string accessRule)
+        private static void Add(IndexWriter writer, string name, string extension, string body, params string[] accessRules)
         {
             Document doc = new Document();
             doc.Add(new TextField("name", name, Field.Store.YES));
@@ -72,7 +73,7 @@ namespace PELVIFEN.Tests
             doc.Add(new StringField("fullname", "/docs/" + name + "." + extension, Field.Store.YES));
             doc.Add(new TextField("body", body, Field.Store.YES));
             doc.Add(new TextField("fts", name + " " + body, Field.Store.NO));
-            if (accessRule != null)
+            foreach (string accessRule in accessRules)
                 doc.Add(new StringField("ACCESSRULE", accessRule, Field.Store.YES));
             writer.AddDocument(doc);
         }
