@@ -22,23 +22,25 @@ namespace PELVIFEN.Plugin.RTF
 		//-----------------------------
         public string Extract(string path)
 		{
-            RichTextBox c_rtf = new RichTextBox();
-            try
+            using (RichTextBox c_rtf = new RichTextBox())
             {
-                // Mono's RichTextBox loads any content as RTF, where Windows' refuses what is not RTF.
-                if (!System.IO.File.ReadAllText(path).StartsWith(@"{\rtf")) return "";
-                c_rtf.LoadFile(path);
-            }
-            catch (Exception)
-            {
-                // Any failure to load, such as a missing file or content that is not valid RTF,
-                // yields empty text rather than an exception.
-                return ""; 
-            }
+                try
+                {
+                    // Mono's RichTextBox loads any content as RTF, where Windows' refuses what is not RTF.
+                    if (!System.IO.File.ReadAllText(path).StartsWith(@"{\rtf")) return "";
+                    c_rtf.LoadFile(path);
+                }
+                catch (Exception)
+                {
+                    // Any failure to load, such as a missing file or content that is not valid RTF,
+                    // yields empty text rather than an exception.
+                    return ""; 
+                }
 
-			// Text is the plain text of the loaded document, without its formatting, which is what
-			// the indexer needs.
-			return c_rtf.Text;
+				// Text is the plain text of the loaded document, without its formatting, which is what
+				// the indexer needs.
+				return c_rtf.Text;
+            }
 		}
 		
 		//-----------------------------

@@ -139,8 +139,8 @@ Public Class WebSiteInstaller
 
                 x.CreateDir(workingFolder.FullName & "\index", "EVERYONE")
                 x.CreateDir(workingFolder.FullName, "EVERYONE")
-            Catch ex As Exception
-
+            Catch ex As PlatformNotSupportedException
+                ' No folder permissions on this platform (Mono): the folder stays as created.
             End Try
             setDotNetVersion(CInt(webID), "Scout")
 
@@ -154,6 +154,7 @@ Public Class WebSiteInstaller
             MsgBox(ex.ToString)
 
             Me.Rollback(stateSaver)
+            Throw
         End Try
     End Sub
 

@@ -30,7 +30,9 @@ Public Class frmSelectSite
                 oObj = New SiteDesc(CStr(Site.Properties("ServerComment").Value), Site.Name)
                 SiteList.Add(oObj)
             End If
+            Site.Dispose()
         Next Site
+        VdirRoot.Dispose()
 
         cboSites.DataSource = SiteList
         ' These names must match SiteDesc property names exactly, since binding resolves them by

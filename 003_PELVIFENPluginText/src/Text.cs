@@ -35,8 +35,9 @@ namespace PELVIFEN.Plugin.Text
             // fetched.
             textReader.XmlResolver = null;
             XmlSerializer deserializer = new XmlSerializer(typeof(TextPluginConfig));
-            object obj = deserializer.Deserialize(textReader);
-            textReader.Close();
+            object obj;
+            try { obj = deserializer.Deserialize(textReader); }
+            finally { textReader.Close(); }
             return (TextPluginConfig)obj;
         }
 

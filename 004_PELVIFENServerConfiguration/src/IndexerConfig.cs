@@ -55,8 +55,9 @@ namespace PELVIFEN.Server.Configuration
 			// fetched.
 			reader.XmlResolver = null;
 			XmlSerializer x = new XmlSerializer(typeof(IndexerConfig));
-			object obj = x.Deserialize(reader);
-			reader.Close();
+			object obj;
+			try { obj = x.Deserialize(reader); }
+			finally { reader.Close(); }
 			return (IndexerConfig) obj;
 		}
 

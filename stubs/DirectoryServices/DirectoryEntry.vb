@@ -11,6 +11,8 @@ Imports System.Xml
 Namespace System.DirectoryServices
 
     Public Class DirectoryEntry
+        ' A component, as the framework's is; it holds no handle for Dispose to release.
+        Inherits ComponentModel.Component
 
         Private ReadOnly file As String
         Friend ReadOnly Element As XmlElement

@@ -28,14 +28,14 @@ Public Class InstallerTests
         Return Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "Pelvifen-" & Guid.NewGuid().ToString("N"))).FullName
     End Function
 
-    Private Shared Sub Run(ByVal program As String, ByVal arguments As String, Optional ByVal windir As String = Nothing)
+    Private Shared Sub Run(ByVal program As String, ByVal arguments As String, Optional ByVal windir As String = Nothing, Optional ByVal exitCode As Integer = 0)
         Dim start As New ProcessStartInfo(program, arguments)
         start.UseShellExecute = False
         If windir IsNot Nothing Then start.EnvironmentVariables("windir") = windir
         start.EnvironmentVariables("MONO_IOMAP") = "all"
         Using process As Process = Process.Start(start)
             If Not process.WaitForExit(120000) Then process.Kill()
-            Assert.Equal(0, process.ExitCode)
+            Assert.Equal(exitCode, process.ExitCode)
         End Using
     End Sub
 
@@ -57,8 +57,8 @@ Public Class InstallerTests
         File.WriteAllText(metabase, "<IIsComputer Name=""localhost""><IIsWebService Name=""W3SVC"">" & sites & "</IIsWebService></IIsComputer>")
     End Sub
 
-    Private Sub Install(Optional ByVal options As String = "")
-        Run("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "InstallUtil.exe") & options & " " & Path.Combine(folder, "WebSiteInstaller.exe"), windir)
+    Private Sub Install(Optional ByVal options As String = "", Optional ByVal exitCode As Integer = 0)
+        Run("mono", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "InstallUtil.exe") & options & " " & Path.Combine(folder, "WebSiteInstaller.exe"), windir, exitCode)
     End Sub
 
     Private Function VirtualDirectories() As XmlNodeList
@@ -105,6 +105,17 @@ Public Class InstallerTests
 
         Dim scout As XmlElement = Assert.Single(VirtualDirectories().Cast(Of XmlElement)())
         Assert.Equal(folder & "\Web", scout.GetAttribute("Path"))
+    End Sub
+
+    <Fact>
+    Public Sub InstallThatFailsEndsInAnError()
+        WriteMetabase("<IIsWebServer Name=""1"" ServerComment=""Default Web Site""><IIsWebVirtualDir Name=""Root"" /></IIsWebServer>")
+        File.WriteAllText(Path.Combine(folder, "config.xml"), "<IndexerConfig>")
+
+        ' The installer shows the error in a message box: answer it as a user does.
+        Using answer As Process = Process.Start("xdotool", "search --sync --name ^WebSiteInstaller$ windowfocus --sync key Return")
+            Install(exitCode:=1)
+        End Using
     End Sub
 
     <Fact>
