@@ -109,7 +109,7 @@ Public Class InstallerTests
 
     <Fact>
     Public Sub InstallThatFailsEndsInAnError()
-        WriteMetabase("<IIsWebServer Name=""1"" ServerComment=""Default Web Site""><IIsWebVirtualDir Name=""Root"" /></IIsWebServer>")
+        ' On the one site of the stand-in metabase that the test's windir holds.
         File.WriteAllText(Path.Combine(folder, "config.xml"), "<IndexerConfig>")
 
         ' The installer shows the error in a message box: answer it as a user does.
