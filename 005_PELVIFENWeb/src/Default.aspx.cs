@@ -159,9 +159,9 @@ namespace PELVIFEN.Web
                     andQuery.Add(must, Occur.MUST);
                 }
 
-                foreach (String mn in currentGroups)
+                foreach (String groupName in currentGroups)
                 {
-                    andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + mn)), Occur.MUST_NOT);
+                    andQuery.Add(new TermQuery(new Term("ACCESSRULE", "DENY" + groupName)), Occur.MUST_NOT);
                 }
 
 
@@ -169,9 +169,9 @@ namespace PELVIFEN.Web
 
 
                 BooleanQuery perQ = new BooleanQuery();
-                foreach (String mn in currentGroups)
+                foreach (String groupName in currentGroups)
                 {
-                    perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + mn)), Occur.SHOULD);
+                    perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + groupName)), Occur.SHOULD);
                 }
                 perQ.Add(new TermQuery(new Term("ACCESSRULE", "ALLOW" + Request.ServerVariables["AUTH_USER"])), Occur.SHOULD);
                 andQuery.Add(perQ, Occur.MUST);
@@ -210,7 +210,7 @@ namespace PELVIFEN.Web
 
                     TokenStream tokenStream2 = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
 
-                    string extension = doc.Get("extension").ToString();
+                    string extension = doc.Get("extension");
                     if (extension.ToLower() == "bmp" 
                         || extension.ToLower() == "jpg" 
                         || extension.ToLower() == "jpeg" 
@@ -229,13 +229,13 @@ namespace PELVIFEN.Web
                         {
                             if (Server.HtmlEncode(body).Split(" ".ToCharArray()).Length > 200)
                             {
-                                string bod = "";
-                                string[] bods = Server.HtmlEncode(body).Split(" ".ToCharArray());
-                                for (int bodd = 0; bodd < 75; bodd++)
+                                string firstWords = "";
+                                string[] words = Server.HtmlEncode(body).Split(" ".ToCharArray());
+                                for (int word = 0; word < 75; word++)
                                 {
-                                    bod = bod + " " + bods[bodd].ToString();
+                                    firstWords = firstWords + " " + words[word];
                                 }
-                                row["sample"] = bod;
+                                row["sample"] = firstWords;
                             }
                             else
                             {
@@ -475,14 +475,14 @@ namespace PELVIFEN.Web
 
                 if (currentPage != 0)
                 {
-                    DataRow preusPage = Paging.NewRow();
-                    preusPage["html"] = "<a title=\"Goto the previous page of results.\" class=\"pagePrev\" href=\"Default.aspx?q=" + HttpUtility.UrlEncode(SearchQuery) + paramsS + "&start=" + ((currentPage * 10) - 10) + "\">Previous</a>&nbsp;";
-                    Paging.Rows.InsertAt(preusPage, 0);
+                    DataRow previousRow = Paging.NewRow();
+                    previousRow["html"] = "<a title=\"Goto the previous page of results.\" class=\"pagePrev\" href=\"Default.aspx?q=" + HttpUtility.UrlEncode(SearchQuery) + paramsS + "&start=" + ((currentPage * maxResults) - maxResults) + "\">Previous</a>&nbsp;";
+                    Paging.Rows.InsertAt(previousRow, 0);
                 }
                 if (currentPage < this.pageCount)
                 {
                     DataRow nextRow = Paging.NewRow();
-                    nextRow["html"] = "<a title=\"Goto the next page of results.\" class=\"pageNext\" href=\"Default.aspx?q=" + HttpUtility.UrlEncode(SearchQuery) + paramsS + "&start=" + ((currentPage * 10) + 10) + "\">Next</a>";
+                    nextRow["html"] = "<a title=\"Goto the next page of results.\" class=\"pageNext\" href=\"Default.aspx?q=" + HttpUtility.UrlEncode(SearchQuery) + paramsS + "&start=" + ((currentPage * maxResults) + maxResults) + "\">Next</a>";
                     Paging.Rows.Add(nextRow);
                 }
 
