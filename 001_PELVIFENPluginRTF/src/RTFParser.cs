@@ -59,9 +59,7 @@ namespace PELVIFEN.Plugin.RTF
 		{
 			get
 			{
-				string[] ext = new string[1];
-				ext[0] = ".rtf";
-				return ext;
+				return new string[] { ".rtf" };
 			}
 		}
 
