@@ -180,9 +180,8 @@ Public Class WebSiteInstaller
     End Sub
 
     Private Function getWebCount() As Integer
-        Dim entiry As New DirectoryEntry("IIS://localhost/W3SVC")
-        Dim cnt As Integer = 1
-        For Each v As DirectoryEntry In entiry.Children
+        Dim directoryEntry As New DirectoryEntry("IIS://localhost/W3SVC")
+        For Each v As DirectoryEntry In directoryEntry.Children
             If v.SchemaClassName = "IIsWebServer" Then
                 getWebCount += 1
             End If
@@ -192,7 +191,6 @@ Public Class WebSiteInstaller
     Private Function getWebID(ByVal index As Integer) As String
         Dim siteCount As Integer
         Dim directoryEntry As New DirectoryEntry("IIS://localhost/W3SVC")
-        Dim cnt As Integer = 1
 
         For Each v As DirectoryEntry In directoryEntry.Children
             If v.SchemaClassName = "IIsWebServer" Then
@@ -261,7 +259,7 @@ Public Class WebSiteInstaller
                 If SiteID = v.Name Then
 
                     Dim vd1 As DirectoryEntry = v.Children.Find("Root", "IIsWebVirtualDir").Children.Add("Scout", "IIsWebVirtualDir")
-                    vd1.Properties("Path")(0) = WorkingFolder.FullName
+                    vd1.Properties("Path")(0) = workingFolder.FullName
 
                     vd1.Properties("AccessFlags")(0) = 513
                     vd1.Properties("FrontPageWeb")(0) = 1
@@ -332,12 +330,12 @@ Public Class WebSiteInstaller
             link = WshShell.CreateShortcut(targetPath & "\Scout Server Manager.lnk")
             'Set WshShortcut object properties. WindowStyle set to 1 activates and displays the window.
             With link
-                .TargetPath = WorkingFolder.FullName & "\ScoutServerManager.exe"
+                .TargetPath = workingFolder.FullName & "\ScoutServerManager.exe"
                 .WindowStyle = 1
                 .Description = "Scout Server Manager"
-                .WorkingDirectory = WorkingFolder.FullName
+                .WorkingDirectory = workingFolder.FullName
                 .Description = "The Scout Server Manager, allow you to change the Scout indexing service options."
-                .IconLocation = WorkingFolder.FullName & "\ScoutServerManager.exe, 0"
+                .IconLocation = workingFolder.FullName & "\ScoutServerManager.exe, 0"
                 .Save()
             End With
         Catch ex As Exception

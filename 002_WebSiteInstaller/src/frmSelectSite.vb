@@ -17,7 +17,7 @@ Public Class frmSelectSite
         Dim VdirRoot As System.DirectoryServices.DirectoryEntry = New System.DirectoryServices.DirectoryEntry("IIS://localhost/W3SVC")
         Dim Site As System.DirectoryServices.DirectoryEntry
         Dim SiteList As ArrayList
-        Dim oObj As SiteDesc
+        Dim SiteItem As SiteDesc
 
         SiteList = New ArrayList()
 
@@ -27,8 +27,8 @@ Public Class frmSelectSite
             If Site.SchemaClassName = "IIsWebServer" Then
                 ' The directory entry name becomes the value returned as the selected site;
                 ' ServerComment is only displayed.
-                oObj = New SiteDesc(CStr(Site.Properties("ServerComment").Value), Site.Name)
-                SiteList.Add(oObj)
+                SiteItem = New SiteDesc(CStr(Site.Properties("ServerComment").Value), Site.Name)
+                SiteList.Add(SiteItem)
             End If
             Site.Dispose()
         Next Site
