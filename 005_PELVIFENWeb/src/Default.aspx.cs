@@ -150,8 +150,8 @@ namespace PELVIFEN.Web
                     }
 
             
-                    Query must2 = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
-                    andQuery.Add(must2, Occur.MUST);
+                    Query formatQuery = new QueryParser(Lucene.Net.Util.LuceneVersion.LUCENE_48, "fts", analyzer).Parse(qString);
+                    andQuery.Add(formatQuery, Occur.MUST);
                 }
                 else
                 {
@@ -200,15 +200,15 @@ namespace PELVIFEN.Web
 
                     DataRow row = Results.NewRow();
 
-                    TokenStream tokenStream = analyzer.GetTokenStream("name", new StringReader(Server.HtmlEncode(doc.Get("name"))));
-                    row["title"] = highlighter.GetBestFragments(tokenStream, Server.HtmlEncode(doc.Get("name")), 8, "...");
+                    TokenStream nameTokens = analyzer.GetTokenStream("name", new StringReader(Server.HtmlEncode(doc.Get("name"))));
+                    row["title"] = highlighter.GetBestFragments(nameTokens, Server.HtmlEncode(doc.Get("name")), 8, "...");
 
                     if (row["title"].ToString() == "")
                         row["title"] = doc.Get("name");
                     row["title"] = row["title"] + "." + doc.Get("extension");
                     row["path"] = Server.HtmlEncode(path);
 
-                    TokenStream tokenStream2 = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
+                    TokenStream bodyTokens = analyzer.GetTokenStream("body", new StringReader(Server.HtmlEncode(body)));
 
                     string extension = doc.Get("extension");
                     if (extension.ToLower() == "bmp" 
@@ -224,7 +224,7 @@ namespace PELVIFEN.Web
                     }
                     else
                     {
-                        row["sample"] = highlighter.GetBestFragments(tokenStream2, Server.HtmlEncode(body), 8, "...");
+                        row["sample"] = highlighter.GetBestFragments(bodyTokens, Server.HtmlEncode(body), 8, "...");
                         if (row["sample"].ToString() == "")
                         {
                             if (Server.HtmlEncode(body).Split(" ".ToCharArray()).Length > 200)
