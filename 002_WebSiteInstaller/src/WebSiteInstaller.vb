@@ -135,10 +135,10 @@ Public Class WebSiteInstaller
                     System.IO.Directory.CreateDirectory(workingFolder.FullName & "\index")
                 End If
 
-                Dim x As New setPerm
+                Dim permissions As New setPerm
 
-                x.CreateDir(workingFolder.FullName & "\index", "EVERYONE")
-                x.CreateDir(workingFolder.FullName, "EVERYONE")
+                permissions.CreateDir(workingFolder.FullName & "\index", "EVERYONE")
+                permissions.CreateDir(workingFolder.FullName, "EVERYONE")
             Catch ex As PlatformNotSupportedException
                 ' No folder permissions on this platform (Mono): the folder stays as created.
             End Try
@@ -258,16 +258,16 @@ Public Class WebSiteInstaller
             If v.SchemaClassName = "IIsWebServer" Then
                 If SiteID = v.Name Then
 
-                    Dim vd1 As DirectoryEntry = v.Children.Find("Root", "IIsWebVirtualDir").Children.Add("Scout", "IIsWebVirtualDir")
-                    vd1.Properties("Path")(0) = workingFolder.FullName
+                    Dim VDirEntry As DirectoryEntry = v.Children.Find("Root", "IIsWebVirtualDir").Children.Add("Scout", "IIsWebVirtualDir")
+                    VDirEntry.Properties("Path")(0) = workingFolder.FullName
 
-                    vd1.Properties("AccessFlags")(0) = 513
-                    vd1.Properties("FrontPageWeb")(0) = 1
-                    vd1.CommitChanges()
+                    VDirEntry.Properties("AccessFlags")(0) = 513
+                    VDirEntry.Properties("FrontPageWeb")(0) = 1
+                    VDirEntry.CommitChanges()
 
-                    vd1.Invoke("AppCreate", New Object() {True})
-                    vd1.CommitChanges()
-                    Return vd1
+                    VDirEntry.Invoke("AppCreate", New Object() {True})
+                    VDirEntry.CommitChanges()
+                    Return VDirEntry
                 End If
             End If
         Next

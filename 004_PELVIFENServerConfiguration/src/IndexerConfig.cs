@@ -54,9 +54,9 @@ namespace PELVIFEN.Server.Configuration
 			// Setting XmlResolver to null stops external entities or DTDs in the file from being
 			// fetched.
 			reader.XmlResolver = null;
-			XmlSerializer x = new XmlSerializer(typeof(IndexerConfig));
+			XmlSerializer serializer = new XmlSerializer(typeof(IndexerConfig));
 			object obj;
-			try { obj = x.Deserialize(reader); }
+			try { obj = serializer.Deserialize(reader); }
 			finally { reader.Close(); }
 			return (IndexerConfig) obj;
 		}
@@ -66,11 +66,11 @@ namespace PELVIFEN.Server.Configuration
 		/// </summary>
 		public void Save(string location)
 		{
-			XmlSerializer x = new XmlSerializer(typeof(IndexerConfig));
+			XmlSerializer serializer = new XmlSerializer(typeof(IndexerConfig));
 			// StreamWriter overwrites any existing file; an exception in Serialize leaves it open
 			// and partly written.
 			StreamWriter writer = new StreamWriter(location);
-			x.Serialize(writer, this);
+			serializer.Serialize(writer, this);
 			writer.Close();
 		}
 	}
