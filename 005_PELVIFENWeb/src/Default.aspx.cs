@@ -60,10 +60,6 @@ namespace PELVIFEN.Web
                         else
                             searchException = true;
                     }
-                    catch (ParseException)
-                    {
-                        searchException = true;
-                    }
                     catch (Exception ex)
                     {
                         searchException = true;
